@@ -62,6 +62,14 @@ Public Module IODDChecker
 
     Function CheckIODD11DefinitionsXML(ByVal File As String, ByVal XSDFile As String, ByVal Version As IODD_VERSION) As XmlDocument
         Dim Doc As XmlDocument = Nothing
+        ' A missing, not well-formed or not valid file gives Nothing; Validate without a handler
+        ' throws on the first error.
+        Try
+            Doc = ValidateIODD11XMLFile(File, XSDFile, Version)
+            Doc.Validate(Nothing)
+        Catch
+            Doc = Nothing
+        End Try
         Return Doc
     End Function
 
@@ -89,9 +97,12 @@ Public Module IODDChecker
         Doc.Schemas.Add(Nothing, XSDFile)
         xsdtypename = "http://www.io-link.com/IODD/2010/10"
 
-        'If using XMLSchemaReader, Read() must be called prior to calling accessing the validation results.
-        While xrTarget.Read()
-        End While
+        'Load the file; the caller validates it against Doc.Schemas with Doc.Validate.
+        Try
+            Doc.Load(xrTarget)
+        Finally
+            xrTarget.Close()
+        End Try
 
         Return Doc
 

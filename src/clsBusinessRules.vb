@@ -44,7 +44,7 @@ Public Class clsBusinessRules
             Dim iodd As clsIODD.eIODDType
             Dim sRes As String
             Dim Res As clsTestCases.sResult
-            Dim c As IODDChecker.clsIODD
+            Dim c As clsIODD
             Dim oneTC As String
             Dim bPosMessage As Boolean = False
             Dim bWarnings As Boolean = True
