@@ -22,7 +22,10 @@ Public Class clsTestCases
     End Structure
 
     Private myIODD As clsXMLInfo
-    Private myTCases As New List(Of String)
+    ''' <summary>
+    ''' names of the test cases
+    ''' </summary>
+    Public ReadOnly TCases As New List(Of String)
 #End Region
 
 #Region "constructor"
@@ -34,20 +37,11 @@ Public Class clsTestCases
     Public Sub New(ByVal File As String, ByVal IODDType As clsIODD.eIODDType)
         Dim sXML As String = My.Computer.FileSystem.ReadAllText(File)
         myIODD = New clsXMLInfo(sXML)
-        If IODDType = clsIODD.eIODDType.IODD1_1 Then myTCases.AddRange({"StdVariableRef", "UnitCode", "Texts"})
+        If IODDType = clsIODD.eIODDType.IODD1_1 Then TCases.AddRange({"StdVariableRef", "UnitCode", "Texts"})
     End Sub
 #End Region
 
 #Region "public methods"
-    ''' <summary>
-    ''' names of the test cases
-    ''' </summary>
-    Public ReadOnly Property TCases As List(Of String)
-        Get
-            Return myTCases
-        End Get
-    End Property
-
     ''' <summary>
     ''' run one test case
     ''' </summary>
