@@ -88,17 +88,17 @@ Public Module IODDChecker
 
         Doc = New XmlDocument
 
-        'Create a validating reader rooted by the source reader.
+        'Create a reader of the source file; the reader itself does not validate.
         xrTarget = XmlReader.Create(File, New XmlReaderSettings() With {.DtdProcessing = DtdProcessing.Prohibit})
 
-        'XSD Validierung des XMLs
-
-        'ISDU XSD 1.0 IODD1.0.xsd
-        Doc.Schemas.Add(Nothing, XSDFile)
-        xsdtypename = "http://www.io-link.com/IODD/2010/10"
-
-        'Load the file; the caller validates it against Doc.Schemas with Doc.Validate.
         Try
+            'XSD Validierung des XMLs
+
+            'ISDU XSD 1.0 IODD1.0.xsd
+            Doc.Schemas.Add(Nothing, XSDFile)
+            xsdtypename = "http://www.io-link.com/IODD/2010/10"
+
+            'Load the file; the caller validates it against Doc.Schemas with Doc.Validate.
             Doc.Load(xrTarget)
         Finally
             xrTarget.Close()

@@ -266,7 +266,11 @@ Public Class clsXMLInfo
 			l2 = InStr(Mid(Path, i), ")") + (i - 1)
 			i = l2 + 1
 			sIndex = Mid(Path, l1 + 1, l2 - l1 - 1)
-			If (Val(sIndex) = 0) Then Path = Mid(Path, 1, l1 - 1) & Mid(Path, l2 + 1)
+			If (Val(sIndex) = 0) Then
+				Path = Mid(Path, 1, l1 - 1) & Mid(Path, l2 + 1)
+				' the path is shorter now, so the scan goes on where the removed index stood
+				i = l1
+			End If
 		Loop
 
 		Return Path

@@ -108,6 +108,13 @@ Public Class IODDCheckerTests
     End Sub
 
     <Fact>
+    Public Sub XMLInfo_EachZeroIndexNamesTheFirstSibling()
+        Dim Info As New clsXMLInfo("<R><A><B x=""1""/><B x=""2""/></A></R>")
+        Assert.Equal("1", Info.GetValue("R(0)\A(0)\B(0)", "x"))
+        Assert.Equal("2", Info.GetValue("R(0)\A(0)\B(1)", "x"))
+    End Sub
+
+    <Fact>
     Public Sub BusinessRules_NoIODDOrNotWellFormedIsOneError()
         Dim Rules As New clsBusinessRules
         Dim PL As New Dictionary(Of String, clsBaseParameter)
