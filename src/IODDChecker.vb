@@ -84,8 +84,6 @@ Public Module IODDChecker
         Dim Doc As XmlDocument
         Dim xrTarget As XmlReader
 
-        Dim xsdtypename As String
-
         Doc = New XmlDocument
 
         'Create a reader of the source file; the reader itself does not validate.
@@ -96,7 +94,6 @@ Public Module IODDChecker
 
             'ISDU XSD 1.0 IODD1.0.xsd
             Doc.Schemas.Add(Nothing, XSDFile)
-            xsdtypename = "http://www.io-link.com/IODD/2010/10"
 
             'Load the file; the caller validates it against Doc.Schemas with Doc.Validate.
             Doc.Load(xrTarget)
