@@ -55,11 +55,9 @@ Public MustInherit Class clsParser
 	''' <returns>filename of IODD file</returns>
 	Public Function GetFileName() As String
         If myParameters.ContainsKey("-f") Then
-            Dim os As clsBaseParameter
-            os = CType(myParameters("-f"), clsBaseParameter)
             ' Collection is 1-based, so Item(1) is the first value given for "-f". Without "-f"
             ' the result is an empty string.
-            Return CStr(os.theValue.Item(1))
+            Return CStr(myParameters("-f").theValue.Item(1))
         End If
         Return ""
 

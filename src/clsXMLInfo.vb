@@ -20,14 +20,12 @@ Public Class clsXMLInfo
 		Dim tr As IO.TextReader
 		Dim rd As XmlReader
 		Dim s As String
-		Dim p As Integer
 		Dim Path() As String
 		Col_IODD = New Specialized.NameValueCollection()
 		tr = New IO.StringReader(sXML)
 		' With no resolver, no external resources such as DTDs are loaded during reading.
 		rd = New XmlTextReader(tr) With {.XmlResolver = Nothing}
 		s = ""
-		p = -1
 		ReDim Path(-1)
 		IsNotWellFormed = False
 		Try
