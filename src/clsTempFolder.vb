@@ -24,7 +24,7 @@ Public Class clsTempFolder
 			Return False
 		End Try
 
-		Dim Datei As String = TempPath & "\"
+		Dim Folder As String = TempPath & "\"
 
 		' Each write replaces any file of that name. Any failure returns False and leaves the
 		' files written so far in place.
@@ -33,35 +33,35 @@ Public Class clsTempFolder
             ' Target file names differ from resource names. The main schema name IODD1.1.xsd must
             ' match GetSchemaPath.
             s = My.Resources.IODD_Communication1_1.ToString
-            My.Computer.FileSystem.WriteAllText(Datei & "IODD-Communication1.1.xsd", s, False)
+            My.Computer.FileSystem.WriteAllText(Folder & "IODD-Communication1.1.xsd", s, False)
             s = My.Resources.IODD_Datatypes1_1.ToString
-            My.Computer.FileSystem.WriteAllText(Datei & "IODD-Datatypes1.1.xsd", s, False)
+            My.Computer.FileSystem.WriteAllText(Folder & "IODD-Datatypes1.1.xsd", s, False)
             s = My.Resources.IODD_Events1_1.ToString
-            My.Computer.FileSystem.WriteAllText(Datei & "IODD-Events1.1.xsd", s, False)
+            My.Computer.FileSystem.WriteAllText(Folder & "IODD-Events1.1.xsd", s, False)
             s = My.Resources.IODD_Primitives1_1.ToString
-            My.Computer.FileSystem.WriteAllText(Datei & "IODD-Primitives1.1.xsd", s, False)
+            My.Computer.FileSystem.WriteAllText(Folder & "IODD-Primitives1.1.xsd", s, False)
             s = My.Resources.IODD_StandardDefinitions1_1_XML.ToString
-            WriteStringToFile(Datei & "IODD-StandardDefinitions1.1.xml", s, False)
+            WriteStringToFile(Folder & "IODD-StandardDefinitions1.1.xml", s, False)
             s = My.Resources.IODD_StandardDefinitions1_1_de_XML.ToString
-            WriteStringToFile(Datei & "IODD-StandardDefinitions1.1-de.xml", s, False)
+            WriteStringToFile(Folder & "IODD-StandardDefinitions1.1-de.xml", s, False)
             s = My.Resources.IODD_StandardDefinitions1_1_fr_XML.ToString
-            WriteStringToFile(Datei & "IODD-StandardDefinitions1.1-fr.xml", s, False)
+            WriteStringToFile(Folder & "IODD-StandardDefinitions1.1-fr.xml", s, False)
             s = My.Resources.IODD_StandardDefinitions1_1.ToString
-            My.Computer.FileSystem.WriteAllText(Datei & "IODD-StandardDefinitions1.1.xsd", s, False)
+            My.Computer.FileSystem.WriteAllText(Folder & "IODD-StandardDefinitions1.1.xsd", s, False)
             s = My.Resources.IODD_StandardUnitDefinitions1_1_XML.ToString
-            WriteStringToFile(Datei & "IODD-StandardUnitDefinitions1.1.xml", s, False)
+            WriteStringToFile(Folder & "IODD-StandardUnitDefinitions1.1.xml", s, False)
             s = My.Resources.IODD_StandardUnitDefinitions1_1_de_XML.ToString
-            WriteStringToFile(Datei & "IODD-StandardUnitDefinitions1.1-de.xml", s, False)
+            WriteStringToFile(Folder & "IODD-StandardUnitDefinitions1.1-de.xml", s, False)
             s = My.Resources.IODD_StandardUnitDefinitions1_1_fr_XML.ToString
-            WriteStringToFile(Datei & "IODD-StandardUnitDefinitions1.1-fr.xml", s, False)
+            WriteStringToFile(Folder & "IODD-StandardUnitDefinitions1.1-fr.xml", s, False)
             s = My.Resources.IODD_UserInterface1_1.ToString
-            My.Computer.FileSystem.WriteAllText(Datei & "IODD-UserInterface1.1.xsd", s, False)
+            My.Computer.FileSystem.WriteAllText(Folder & "IODD-UserInterface1.1.xsd", s, False)
             s = My.Resources.IODD_Variables1_1.ToString
-            My.Computer.FileSystem.WriteAllText(Datei & "IODD-Variables1.1.xsd", s, False)
+            My.Computer.FileSystem.WriteAllText(Folder & "IODD-Variables1.1.xsd", s, False)
             s = My.Resources.IODD1_1.ToString
-            My.Computer.FileSystem.WriteAllText(Datei & "IODD1.1.xsd", s, False)
+            My.Computer.FileSystem.WriteAllText(Folder & "IODD1.1.xsd", s, False)
             s = My.Resources.xml.ToString
-            My.Computer.FileSystem.WriteAllText(Datei & "xml.xsd", s, False)
+            My.Computer.FileSystem.WriteAllText(Folder & "xml.xsd", s, False)
         Catch
             Return False
         End Try
