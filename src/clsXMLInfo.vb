@@ -30,7 +30,7 @@ Public Class clsXMLInfo
 		IsNotWellFormed = False
 		Try
 			With rd
-				Dim sElementPath, SubPath, WPath As String
+				Dim SubPath, WPath As String
 				Dim bGotIndex As Boolean
 				Dim i, j, n, k As Integer
 				While (.Read())
